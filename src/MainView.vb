@@ -12,7 +12,6 @@ Public Class MainView
     Public Sub OnPropertyChanged(e As PropertyChangedEventArgs)
         ' The event is raised only when at least one handler is attached.
         If Not PropertyChangedEvent Is Nothing Then
-            Dim propertyName As String = e.PropertyName
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(e.PropertyName))
         End If
     End Sub
