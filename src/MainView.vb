@@ -12,7 +12,7 @@ Public Class MainView
     Public Sub OnPropertyChanged(e As PropertyChangedEventArgs)
         ' The event is raised only when at least one handler is attached.
         If Not PropertyChangedEvent Is Nothing Then
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(e.PropertyName))
+            RaiseEvent PropertyChanged(Me, e)
         End If
     End Sub
 
